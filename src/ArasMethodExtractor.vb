@@ -36,6 +36,11 @@ Public Class ArasMethodExtractor
 
     Public Overrides Function RunTask() As Boolean
 
+        If Not Me.ArasConnection.Connect Then
+            Me.ReportProgress("Could not connect to Aras", Constants.MessageType.ErrorM)
+            Return False
+        End If
+
         ' Only methods of type VB are fetched.
         Dim res = Me.Innovator.applyAML(AMLMethodVBQuery)
         If res.isError Then
