@@ -23,7 +23,6 @@ Public Class PackageChecker
     Public Overrides Function RunTask() As Boolean
         Me.ReportProgress("Starting: " & Me.Name)
         Me.ReportProgress("Connect to Aras")
-        ' When Connect returns False, nothing more is reported and the task still returns True.
         If Me.ArasConnection.Connect Then
             Me.ReportProgress("Connected")
 
@@ -133,6 +132,9 @@ Public Class PackageChecker
                 Next
             End If
 
+        Else
+            Me.ReportProgress("Could not connect to Aras", Constants.MessageType.ErrorM)
+            Return False
         End If
         Return True
     End Function

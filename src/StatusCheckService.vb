@@ -36,6 +36,9 @@ Public Class StatusCheckService
                 'Sleep for a while
                 System.Threading.Thread.Sleep(IntervalTime)
             Loop
+        Else
+            Me.ReportProgress("Could not connect to Aras", Constants.MessageType.ErrorM)
+            Return False
         End If
 
         Return True

@@ -54,6 +54,9 @@ Public Class ServerTaskTests
         Assert.StartsWith("ItemType - MY_Order , IT04" & Environment.NewLine & "Modified: 2026-11-20 11:15:00", unmatched(0))
 
         Assert.False(Run(messages, "PackageChecker", SampleProperties))
+        Dim wrongPassword As String = TempFile("p.properties", SampleConnection & "ARAS_PASSWORD=wrong")
+        Assert.False(Run(messages, "PackageChecker", "PROPERTYFILE=" & wrongPassword, "PREFIX=MY_"))
+        Assert.Equal("Could not connect to Aras", messages.Last)
     End Sub
 
     <Fact>
@@ -86,6 +89,10 @@ Public Class ServerTaskTests
         Assert.Throws(Of OperationCanceledException)(Function() devTask.RunTask())
         Assert.Equal("Sleeptime (ms): 0", messages(1))
         Assert.Equal("Parts modfied today: 1", messages.Last)
+
+        Dim wrongPassword As String = TempFile("p.properties", SampleConnection & "ARAS_PASSWORD=wrong")
+        Assert.False(Run(messages, "StatusCheckService", "PROPERTYFILE=" & wrongPassword))
+        Assert.Equal("Could not connect to Aras", messages.Last)
     End Sub
 
     <Fact>
