@@ -104,7 +104,7 @@ Friend Module MainModule
             Dim paramTaskName As String = params.Item(0)
 
             'Confirm provided task exists
-            If Not DevTaskFactory.GetDevTaskNames().Contains(paramTaskName) Then
+            If Not DevTaskFactory.GetDevTaskNames().Contains(paramTaskName, StringComparer.OrdinalIgnoreCase) Then
                 WriteLine("Task not valid.", Constants.MessageType.Warning)
                 result = False
             End If
