@@ -8,6 +8,8 @@ Public Class ServerTaskTests
 
     Private Const SampleConnection As String = "ARAS_URL=sample" & vbLf & "ARAS_DATABASE=InnovatorSolutions" & vbLf & "ARAS_USER=admin" & vbLf
 
+    Private ReadOnly _wrongPassword As String = "PROPERTYFILE=" & TempFile("p.properties", SampleConnection & "ARAS_PASSWORD=wrong")
+
     <Fact>
     Public Sub RunAMLReportsTheMatchingItems()
         Dim messages As New List(Of String)
@@ -24,8 +26,7 @@ Public Class ServerTaskTests
         Assert.Equal({"Action not supported: add"}, messages)
 
         messages.Clear()
-        Dim wrongPassword As String = TempFile("p.properties", SampleConnection & "ARAS_PASSWORD=wrong")
-        Assert.False(Run(messages, "RunAML", "PROPERTYFILE=" & wrongPassword, "input=" & addAml))
+        Assert.False(Run(messages, "RunAML", _wrongPassword, "input=" & addAml))
         Assert.Equal({"Could not connect to Aras"}, messages)
     End Sub
 
@@ -54,8 +55,7 @@ Public Class ServerTaskTests
         Assert.StartsWith("ItemType - MY_Order , IT04" & Environment.NewLine & "Modified: 2026-11-20 11:15:00", unmatched(0))
 
         Assert.False(Run(messages, "PackageChecker", SampleProperties))
-        Dim wrongPassword As String = TempFile("p.properties", SampleConnection & "ARAS_PASSWORD=wrong")
-        Assert.False(Run(messages, "PackageChecker", "PROPERTYFILE=" & wrongPassword, "PREFIX=MY_"))
+        Assert.False(Run(messages, "PackageChecker", _wrongPassword, "PREFIX=MY_"))
         Assert.Equal("Could not connect to Aras", messages.Last)
     End Sub
 
@@ -90,8 +90,7 @@ Public Class ServerTaskTests
         Assert.Equal("Sleeptime (ms): 0", messages(1))
         Assert.Equal("Parts modfied today: 1", messages.Last)
 
-        Dim wrongPassword As String = TempFile("p.properties", SampleConnection & "ARAS_PASSWORD=wrong")
-        Assert.False(Run(messages, "StatusCheckService", "PROPERTYFILE=" & wrongPassword))
+        Assert.False(Run(messages, "StatusCheckService", _wrongPassword))
         Assert.Equal("Could not connect to Aras", messages.Last)
     End Sub
 
