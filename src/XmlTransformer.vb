@@ -63,14 +63,13 @@ Public Class XmlTransformer
     End Function
 
     Public Overrides Function ValidateParameters() As Boolean
-        ' inValid means "input is valid". Both inputs are checked so that both missing-parameter
-        ' messages can be shown together.
-        Dim inValid As Boolean = True
+        ' Both inputs are checked so that both missing-parameter messages can be shown together.
+        Dim inputValid As Boolean = True
         Dim xslValid As Boolean = True
 
         Me._xmlInputFilePath = Me.CommonParameterValidation.GetFileFromInput("input")
         If (Me._xmlInputFilePath = String.Empty) Then
-            inValid = False
+            inputValid = False
         End If
 
         Me._xslInputFilePath = Me.CommonParameterValidation.GetFileFromInput("xsl")
@@ -79,10 +78,10 @@ Public Class XmlTransformer
         End If
 
 
-        If inValid AndAlso xslValid Then
+        If inputValid AndAlso xslValid Then
             Return True
         Else
-            If Not inValid Then
+            If Not inputValid Then
                 Me.ReportProgress("input=xml_filepath parameter must be provided", Constants.MessageType.ErrorM)
             End If
 

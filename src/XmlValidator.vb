@@ -48,12 +48,12 @@ Public Class XmlValidator
     End Function
 
     Public Overrides Function ValidateParameters() As Boolean
-        Dim inValid As Boolean = True
+        Dim inputValid As Boolean = True
         Dim xsdValid As Boolean = True
 
         Me._xmlInputFilePath = Me.CommonParameterValidation.GetFileFromInput("input")
         If (Me._xmlInputFilePath = String.Empty) Then
-            inValid = False
+            inputValid = False
         End If
 
         Me._xsdInputFilePath = Me.CommonParameterValidation.GetFileFromInput("xsd")
@@ -63,10 +63,10 @@ Public Class XmlValidator
         End If
 
 
-        If inValid AndAlso xsdValid Then
+        If inputValid AndAlso xsdValid Then
             Return True
         Else
-            If Not inValid Then
+            If Not inputValid Then
                 Me.ReportProgress("input=xml_filepath parameter must be provided", Constants.MessageType.ErrorM)
             End If
 
