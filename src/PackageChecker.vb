@@ -18,7 +18,7 @@ Public Class PackageChecker
     ''' <summary>
     ''' This path is resolved against the executable's folder, not the working directory.
     ''' </summary>
-    Private Const amlQueryPath1 As String = "Aras\AML\Metadata export 11.0.xml"
+    Private Const adminTypesQueryPath As String = "Aras\AML\Metadata export 11.0.xml"
 
     Public Overrides Function RunTask() As Boolean
         Me.ReportProgress("Starting: " & Me.Name)
@@ -27,7 +27,7 @@ Public Class PackageChecker
             Me.ReportProgress("Connected")
 
             'Get all relevant Admin Types
-            Dim amlFilePath As String = IO.Path.Combine(My.Application.Info.DirectoryPath, amlQueryPath1)
+            Dim amlFilePath As String = IO.Path.Combine(My.Application.Info.DirectoryPath, adminTypesQueryPath)
 
 
             Dim amlQuery As String
@@ -80,21 +80,21 @@ Public Class PackageChecker
             sb.AppendLine("***** Package Elements ******")
             'Get all Package Elements
 
-            Dim amlQuery2 As String = "<AML><Item action='get' type='PackageElement'  select='id,config_id,,source_id,element_id'></Item></AML>"
-            Debug.Print(amlQuery2)
-            Dim resultItem2 As Aras.IOM.Item = Me.ArasConnection.GetInnovator.applyAML(amlQuery2)
-            If resultItem2.isError Then
-                Me.ReportProgress(resultItem2.ToString)
+            Dim packageElementsQuery As String = "<AML><Item action='get' type='PackageElement'  select='id,config_id,,source_id,element_id'></Item></AML>"
+            Debug.Print(packageElementsQuery)
+            Dim packageElementsResult As Aras.IOM.Item = Me.ArasConnection.GetInnovator.applyAML(packageElementsQuery)
+            If packageElementsResult.isError Then
+                Me.ReportProgress(packageElementsResult.ToString)
                 Return False
             End If
             Dim matchCount As Integer = 0
-            For Each node2 As System.Xml.XmlNode In resultItem2.nodeList
+            For Each packageElementNode As System.Xml.XmlNode In packageElementsResult.nodeList
                 ' A package element with no element_id child makes SelectSingleNode return
                 ' Nothing, and InnerText then throws.
-                Dim pckelmConfigId As String = node2.SelectSingleNode("element_id").InnerText
+                Dim elementConfigId As String = packageElementNode.SelectSingleNode("element_id").InnerText
                 For Each matchedAdminType As AdminType In adminTypeList
-                    If matchedAdminType.GetConfigId = pckelmConfigId Then
-                        Dim packageName As String = node2.SelectSingleNode("config_id").Attributes("keyed_name").Value
+                    If matchedAdminType.GetConfigId = elementConfigId Then
+                        Dim packageName As String = packageElementNode.SelectSingleNode("config_id").Attributes("keyed_name").Value
                         sb.AppendLine("Package: " & packageName & " pakteterar -> " & matchedAdminType.GetConfigId)
                         ' Every pair is counted. An admin item found in two packages adds 2, and
                         ' removing it a second time does nothing.
