@@ -23,7 +23,7 @@ Public MustInherit Class ArasDevTask
     End Property
     Private _connectionProperties As Dictionary(Of String, String)
 
-    Private _containsValildPropertyFile As Boolean = False
+    Private _containsValidPropertyFile As Boolean = False
 
     Protected ReadOnly Property ArasConnection As Connection
         Get
@@ -70,11 +70,11 @@ Public MustInherit Class ArasDevTask
 
                 Dim propFileLoader As New ConnectionPropertyfileParser(propfilePath)
                 If (propFileLoader.IsPropertyFileValid) Then
-                    Me._containsValildPropertyFile = True
+                    Me._containsValidPropertyFile = True
                     Me._connectionProperties = propFileLoader.Properties
 
                 Else
-                    Me._containsValildPropertyFile = False
+                    Me._containsValidPropertyFile = False
                     For Each errMsg In propFileLoader.ErrorMessages
                         Me.ReportProgress(errMsg, Constants.MessageType.ErrorM)
                     Next
@@ -84,10 +84,10 @@ Public MustInherit Class ArasDevTask
 
         Next
 
-        If Me._containsValildPropertyFile Then
+        If Me._containsValidPropertyFile Then
             Return True
         Else
-            Me.ReportProgress("PropertyFile status: " & Me._containsValildPropertyFile)
+            Me.ReportProgress("PropertyFile status: " & Me._containsValidPropertyFile)
             Me.ReportProgress("No propertyFile provided.", Constants.MessageType.ErrorM)
             Return False
 

@@ -113,11 +113,11 @@ Public Class PackageChecker
             If unmatchedAdminTypeList.Count > 0 Then
                 sb.AppendLine("Unmatched:")
                 For Each unmatchedAdminType In unmatchedAdminTypeList
-                    Dim unmatchedAdminTypeStringBuiler As New System.Text.StringBuilder
+                    Dim unmatchedAdminTypeStringBuilder As New System.Text.StringBuilder
 
-                    unmatchedAdminTypeStringBuiler.AppendLine(unmatchedAdminType.GetArasType & " - " & unmatchedAdminType.GetKeyedName & " , " & unmatchedAdminType.GetConfigId)
-                    unmatchedAdminTypeStringBuiler.AppendLine("Modified: " & unmatchedAdminType.ModificationDate.ToString("yyyy-MM-dd HH:mm:ss"))
-                    unmatchedAdminTypeStringBuiler.AppendLine("Is relationship: " & unmatchedAdminType.IsRelationShip)
+                    unmatchedAdminTypeStringBuilder.AppendLine(unmatchedAdminType.GetArasType & " - " & unmatchedAdminType.GetKeyedName & " , " & unmatchedAdminType.GetConfigId)
+                    unmatchedAdminTypeStringBuilder.AppendLine("Modified: " & unmatchedAdminType.ModificationDate.ToString("yyyy-MM-dd HH:mm:ss"))
+                    unmatchedAdminTypeStringBuilder.AppendLine("Is relationship: " & unmatchedAdminType.IsRelationShip)
 
                     ' Relationship items count toward the unmatched total, but their details are
                     ' not reported.
@@ -125,7 +125,7 @@ Public Class PackageChecker
 
 
                     Else
-                        Me.ReportProgress(unmatchedAdminTypeStringBuiler.ToString, Constants.MessageType.Warning)
+                        Me.ReportProgress(unmatchedAdminTypeStringBuilder.ToString, Constants.MessageType.Warning)
                     End If
 
 

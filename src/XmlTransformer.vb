@@ -39,11 +39,11 @@ Public Class XmlTransformer
 
         Dim results As New StringBuilder
 
-        Dim xmlInfromation As New XmlDocument()
-        xmlInfromation.Load(Me._xmlInputFilePath)
+        Dim xmlInformation As New XmlDocument()
+        xmlInformation.Load(Me._xmlInputFilePath)
 
-        Dim infromationXmlString As String = xmlInfromation.OuterXml
-        Using informationString As New StringReader(infromationXmlString)
+        Dim informationXmlString As String = xmlInformation.OuterXml
+        Using informationString As New StringReader(informationXmlString)
 
             Dim informationReader As XmlReader = XmlReader.Create(informationString)
 
