@@ -114,8 +114,8 @@ Friend Module MainModule
         ' The available tasks are listed whenever the name is missing or not known to the factory.
         If (Not result) Then
             WriteLine("Availible tasks:")
-            For Each _devTask As String In DevTaskFactory.GetDevTaskNames()
-                WriteLine(_devTask)
+            For Each taskName As String In DevTaskFactory.GetDevTaskNames()
+                WriteLine(taskName)
             Next
             result = False
         End If

@@ -52,12 +52,12 @@ Public Class StatusCheckService
 
         For Each param In Me.Parameters
             If param.ToUpper.StartsWith("INTERVAL=") Then
-                Dim split As String = param.Split("=")(1)
+                Dim minutes As String = param.Split("=")(1)
                 ' IsNumeric accepts "1.5", and CInt rounds it to 2. A non-numeric value keeps the
                 ' previous interval.
-                If (IsNumeric(split)) Then
+                If (IsNumeric(minutes)) Then
                     'Minutes
-                    sleeptime = CInt(split)
+                    sleeptime = CInt(minutes)
                     ' The value is in minutes, so "INTERVAL=5" gives 300000 ms. More than 35791
                     ' minutes overflows Integer and throws.
                     sleeptime = sleeptime * 60 * 1000
