@@ -15,7 +15,6 @@ Public Class CommonParameterValidations
     ''' <returns></returns>
     Public Function GetFileFromInput(parameterName As String) As String
         Dim _filePath As String = String.Empty
-        Dim _filefound As Boolean = False
 
         For Each parameter As String In Me.Parameters
             ' Matching is case-insensitive and the name may appear anywhere in the argument. A
@@ -24,10 +23,7 @@ Public Class CommonParameterValidations
             If (parameter.ToUpper().Contains(parameterName.ToUpper() + "=")) Then
                 ' Only the text between the first and second "=" is kept as the path.
                 _filePath = parameter.Split("=")(1)
-                If (System.IO.File.Exists(_filePath)) Then
-                    _filefound = True
-
-                Else
+                If Not System.IO.File.Exists(_filePath) Then
                     _filePath = String.Empty
                 End If
 
@@ -40,17 +36,13 @@ Public Class CommonParameterValidations
 
     Public Function GetPathFromInput(parameterName As String) As String
         Dim _directoryPath As String = String.Empty
-        Dim _filefound As Boolean = False
 
         For Each parameter As String In Me.Parameters
             ' Same matching rules as GetFileFromInput, but the value must be an existing
             ' directory.
             If (parameter.ToUpper().Contains(parameterName.ToUpper() + "=")) Then
                 _directoryPath = parameter.Split("=")(1)
-                If (System.IO.Directory.Exists(_directoryPath)) Then
-                    _filefound = True
-
-                Else
+                If Not System.IO.Directory.Exists(_directoryPath) Then
                     _directoryPath = String.Empty
                 End If
 

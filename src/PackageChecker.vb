@@ -14,7 +14,6 @@ Public Class PackageChecker
     Private _packagePrefix As String
     Private _containsValidPrefix As Boolean = False
 
-    Private Property ConnectionProperties As Dictionary(Of String, String)
     ''' <summary>
     ''' This path is resolved against the executable's folder, not the working directory.
     ''' </summary>

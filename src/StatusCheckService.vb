@@ -22,9 +22,6 @@ Public Class StatusCheckService
         Me.ReportProgress("Sleeptime (ms): " & Me.IntervalTime)
 
         If Me.ArasConnection.Connect Then
-            Dim adq As New AdminQueries(Me.Innovator)
-            Dim itTypeAML As String = adq.GetItemTypeTypeAML
-
             'Start the infinite loop that checks status.
             Do
                 Me.ReportProgress(DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss"))
