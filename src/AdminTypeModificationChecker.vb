@@ -11,6 +11,11 @@ Public Class AdminTypeModificationChecker
         End Get
     End Property
 
+    ''' <summary>
+    ''' Gets the ItemTypes with the properties that AdminType reads.
+    ''' </summary>
+    Private Const ItemTypesQuery As String = "<AML><Item type='ItemType' action='get' select='id,config_id,keyed_name,modified_on,is_relationship'></Item></AML>"
+
     Private _modifiedSince As Date
 
     Public Overrides Function RunTask() As Boolean
@@ -19,7 +24,7 @@ Public Class AdminTypeModificationChecker
             Return False
         End If
 
-        Dim result As Aras.IOM.Item = Me.Innovator.applyAML(New AdminQueries(Me.Innovator).GetItemTypeTypeAML)
+        Dim result As Aras.IOM.Item = Me.Innovator.applyAML(ItemTypesQuery)
         If result.isError Then
             Me.ReportProgress(result.getErrorString, Constants.MessageType.ErrorM)
             Return False
